@@ -1,4 +1,5 @@
 Imports System.Runtime.InteropServices
+<Module: DefaultCharSet(CharSet.Unicode)>
 
 Public Class Registry
 
@@ -42,7 +43,7 @@ Public Class Registry
         Public Shared Function RegDeleteValue(ByVal hKey As Integer, ByVal valueName As String) As Integer
         End Function
         <DllImport("coredll.dll", EntryPoint:="RegEnumKeyEx")> _
-        Public Shared Function RegEnumKeyEx(ByVal hKey As Integer, ByVal dwIndex As Integer, ByVal lpKeyName As String, ByRef lpcbName As Integer, ByVal lpReserved As Integer, ByVal lpClass As String, ByRef lpcbClass As Integer, ByRef lpftLastWriteTime As Object) As Integer
+        Public Shared Function RegEnumKeyEx(ByVal hKey As Integer, ByVal dwIndex As Integer, ByVal lpKeyName As String, ByRef lpcbName As Integer, ByVal lpReserved As Integer, ByVal lpClass As String, ByRef lpcbClass As Integer, ByRef lpftLastWriteTime As Long) As Integer
         End Function
         <DllImport("coredll.dll", EntryPoint:="RegEnumValue")> _
         Public Shared Function RegEnumValue(ByVal hKey As Integer, ByVal dwIndex As Integer, ByVal lpValueName As String, ByRef lpcbValueName As Integer, ByVal lpReserved As Integer, ByRef lpType As Integer, ByVal lpData As String, ByRef lpcbData As Integer) As Integer
