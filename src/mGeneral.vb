@@ -53,6 +53,7 @@ Friend Module mGeneral
         End Try
         Dim OK As Boolean = True
         Try
+            Owner = Encoding.Unicode.GetString(bytes, 0, 72)
         Catch ex As Exception
             OK = False
         End Try
@@ -61,10 +62,10 @@ Friend Module mGeneral
             MessageBox.Show(Cn, "Error Message!", MessageBoxButtons.OK, _
                         MessageBoxIcon.Exclamation, MessageBoxDefaultButton.Button1)
             Application.Exit()
+            Exit Function
         End If
 
 
-        Owner = Encoding.Unicode.GetString(bytes, 0, 72)
         Owner = Owner.TrimEnd(CType("\", Char))
         Owner = Trim(Owner)
         For i = 1 To 6
