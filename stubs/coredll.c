@@ -74,33 +74,25 @@ static size_t to_utf16(const char *s, size_t len, WCHAR *out)
 static char *key_path(int32_t hKey, const WCHAR *subKey)
 {
     static const char *roots[] = { "HKCR", "HKCU", "HKLM", "HKU" };
-    char sub[1024], *path;
-    const char *base;
+    char base[1024], sub[1024];
     uint32_t h = (uint32_t)hKey;
 
     if (h >= 0x80000000u && h <= 0x80000003u) {
         const char *dir = getenv("COREDLL_REGISTRY"), *home = getenv("HOME");
-        char buf[1024];
-        if (!dir || !*dir) {
-            snprintf(buf, sizeof buf, "%s/.coredll-registry", home ? home : ".");
-            dir = buf;
-        }
-        path = malloc(strlen(dir) + 8);
-        sprintf(path, "%s/%s", dir, roots[h - 0x80000000u]);
-        base = NULL;
+        if (dir && *dir)
+            snprintf(base, sizeof base, "%s/%s", dir, roots[h - 0x80000000u]);
+        else
+            snprintf(base, sizeof base, "%s/.coredll-registry/%s", home ? home : ".", roots[h - 0x80000000u]);
     } else if (h >= 1 && h <= MAX_HANDLES && handles[h - 1]) {
-        path = NULL;
-        base = handles[h - 1];
+        snprintf(base, sizeof base, "%s", handles[h - 1]);
     } else {
         return NULL;
     }
     to_utf8(subKey, sub, sizeof sub);
     for (char *p = sub; *p; p++)
         if (*p == '\\') *p = '/';
-    const char *from = base ? base : path;
-    char *full = malloc(strlen(from) + strlen(sub) + 2);
-    sprintf(full, *sub ? "%s/%s" : "%s", from, sub);
-    free(path);
+    char *full = malloc(strlen(base) + strlen(sub) + 2);
+    sprintf(full, *sub ? "%s/%s" : "%s", base, sub);
     return full;
 }
 
