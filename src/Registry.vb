@@ -80,7 +80,7 @@ Public Class Registry
 
         ' This creates the key, or opens it if it already exists. The handle is closed at once
         ' because only the key's existence matters here.
-        Registry.WinApi.RegCreateKeyEx(rootKey, keyName, 0, Nothing, 0, _
+        r = Registry.WinApi.RegCreateKeyEx(rootKey, keyName, 0, Nothing, 0, _
             KEY_ALL_ACCESS, 0, key, disp)
 
         Registry.WinApi.RegCloseKey(key)
@@ -93,7 +93,7 @@ Public Class Registry
         ByVal keyName As String) As Integer
         Dim r As Integer = 0
 
-        Registry.WinApi.RegDeleteKey(rootKey, keyName)
+        r = Registry.WinApi.RegDeleteKey(rootKey, keyName)
 
         Return r
     End Function
@@ -125,8 +125,8 @@ Public Class Registry
             Dim datos() As Byte
             datos = GetValue(rootKey, keyName, valueName)
             If Not (datos Is Nothing) Then
-                ' Any terminating null stored with the text is kept in the returned string.
-                data = Text.Encoding.Unicode.GetString(datos, 0, datos.Length)
+                ' Any terminating null stored with the text is trimmed from the returned string.
+                data = Text.Encoding.Unicode.GetString(datos, 0, datos.Length).TrimEnd(ControlChars.NullChar)
             End If
         Catch
         End Try
@@ -198,8 +198,9 @@ Public Class Registry
         Dim T() As String
         ' Stored data ends with two nulls, so the split yields two trailing empty items, which the
         ' ReDim drops. For "a\0b\0\0" the split gives {"a","b","",""} and the result is {"a","b"}.
+        ' A missing value or key gives one empty item, and so an empty result.
         T = Split(cad, ControlChars.NullChar)
-        ReDim a(T.Length - 3)
+        ReDim a(Math.Max(T.Length - 3, -1))
         For i = 0 To a.Length - 1
             a(i) = T(i)
         Next i
@@ -306,6 +307,7 @@ Public Class Registry
             ' If the key cannot be opened, this is never reached and the function returns Nothing.
             ' A key with no subkeys gives a zero-length array.
             ListKeys = CType(v, Array)
+            Registry.WinApi.RegCloseKey(key)
         End If
     End Function
 
@@ -338,6 +340,8 @@ Public Class Registry
                 ' UTF-16, and its first TamBuffVal bytes become the raw data.
                 valor = Left(valor, TamBuffVal)
                 valor_byte = Text.Encoding.Unicode.GetBytes(valor)
+                ' Data longer than the 255-byte buffer was not copied, so it is read whole by name.
+                If TamBuffVal > 255 Then valor_byte = GetValue(rootkey, subkey, nom)
                 ' ReDim gives each entry its own array, so the items added to the list do not
                 ' share data even though v is reused.
                 ReDim v.data(TamBuffVal - 1)
@@ -362,6 +366,7 @@ Public Class Registry
                 valores(cont) = CType(lista(cont), Registry.valor_registro)
             Next cont
             ListValues = CType(valores, Array)
+            Registry.WinApi.RegCloseKey(key)
         End If
     End Function
 
@@ -553,8 +558,9 @@ Public Class Registry
                 Dim v() As String
                 ' Tokens must be separated by single spaces, which matches the output of
                 ' ValorRegistroACadenaGuardar. Each token is read as hex, and a token above FF
-                ' makes CByte throw OverflowException.
+                ' makes CByte throw OverflowException. Empty text gives no bytes.
                 v = Split(Trim(valor), " ")
+                If Trim(valor) = "" Then ReDim v(-1)
                 ReDim donde(v.Length - 1)
                 For cont = 0 To v.Length - 1
                     donde(cont) = CByte(Val("&h" & v(cont)))

@@ -26,6 +26,8 @@ Public Class RegistryTests
         Registry.SetInt(HKCU, Key, "I", -7)
         Registry.SetBinary(HKCU, Key, "B", New Byte() {1, 2, 255})
         Assert.Equal("text", Registry.GetString(HKCU, Key, "S"))
+        Registry.SetValue(HKCU, Key, "Z", Text.Encoding.Unicode.GetBytes("text" & vbNullChar), Registry.REG_SZ)
+        Assert.Equal("text", Registry.GetString(HKCU, Key, "Z"))
         Assert.Equal(Text.Encoding.Unicode.GetBytes("%TEMP%"), Registry.GetValue(HKCU, Key, "E"))
         Assert.Equal({"a", "b"}, Registry.GetStringMulti(HKCU, Key, "M"))
         Assert.Equal(-7, Registry.GetInt(HKCU, Key, "I"))
@@ -45,6 +47,7 @@ Public Class RegistryTests
         Assert.Equal("", Registry.GetString(HKCU, Key, "Missing"))
         Assert.Equal(0, Registry.GetInt(HKCU, Key, "Missing"))
         Assert.Null(Registry.GetBinary(HKCU, Key, "Missing"))
+        Assert.Empty(Registry.GetStringMulti(HKCU, Key, "Missing"))
     End Sub
 
     <Fact>
@@ -53,12 +56,21 @@ Public Class RegistryTests
         Registry.CreateKey(HKCU, Key & "\a")
         Registry.SetInt(HKCU, Key, "z", 5)
         Registry.SetString(HKCU, Key, "y", "hi")
+        Dim long600(599) As Byte
+        long600(599) = 7
+        Registry.SetBinary(HKCU, Key, "x", long600)
         Assert.Equal({"a", "b"}, Registry.ListKeys(HKCU, Key))
         Dim values() As Registry.valor_registro = Registry.ListValues(HKCU, Key)
-        Assert.Equal({"y", "z"}, values.Select(Function(v) v.nombre))
-        Assert.Equal({Registry.REG_SZ, Registry.REG_DWORD}, values.Select(Function(v) v.tipo))
-        Assert.Equal(Text.Encoding.Unicode.GetBytes("hi"), values(0).data)
-        Assert.Equal(BitConverter.GetBytes(5), values(1).data)
+        Assert.Equal({"x", "y", "z"}, values.Select(Function(v) v.nombre))
+        Assert.Equal({Registry.REG_BINARY, Registry.REG_SZ, Registry.REG_DWORD}, values.Select(Function(v) v.tipo))
+        Assert.Equal(long600, values(0).data)
+        Assert.Equal(Text.Encoding.Unicode.GetBytes("hi"), values(1).data)
+        Assert.Equal(BitConverter.GetBytes(5), values(2).data)
+        ' Each listing closes the key it opened, so the device's handles do not run out.
+        For i As Integer = 1 To 300
+            Assert.NotNull(Registry.ListKeys(HKCU, Key))
+            Assert.NotNull(Registry.ListValues(HKCU, Key))
+        Next
         Assert.Null(Registry.ListKeys(HKCU, "Software\Missing"))
     End Sub
 
