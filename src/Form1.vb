@@ -143,6 +143,7 @@ Partial Public Class Form1
 		End Try
 		Cursor.Current = Cursors.WaitCursor
 		qtymovida = 0
+		movido = False
 		For Each E1 In filestomove
 			indmov = False
 			movefiles("\Windows\" & E1, "\" & Trim(ComboBox2.Text) & "\PI_DLLs\" & E1)
@@ -185,12 +186,12 @@ Partial Public Class Form1
 			For Each E1 In filestomove
 				movefiles(storage & "\" & E1, "\Windows\" & E1)
 				' Deletes the card copy only when the move back left both copies.
-				If (IO.File.Exists("\Windows\" & E1) And IO.File.Exists("\" & Trim(ComboBox2.Text) & "\PI_DLLs\" & E1)) Then
+				If (IO.File.Exists("\Windows\" & E1) And IO.File.Exists(storage & "\" & E1)) Then
 					Try
-						DeleteFile("\" & Trim(ComboBox2.Text) & "\PI_DLLs\" & E1)
+						DeleteFile(storage & "\" & E1)
 					Catch ex As Exception
 						MsgBox("File " & E1 & " in use." _
-						  & "The program was unable to delete this file from \" & Trim(ComboBox2.Text) & "\PI_DLLs\")
+						  & "The program was unable to delete this file from " & storage & "\")
 					End Try
 				End If
 			Next
