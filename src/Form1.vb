@@ -1,4 +1,4 @@
-Imports System.io
+Imports System.IO
 
 ''' <summary>
 ''' Description of Form1.
@@ -31,30 +31,31 @@ Partial Public Class Form1
 	
 	Private Sub Form1_Load(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Load
 		Dim res As String = ""
-		Dim laow As Boolean = False
+		Dim cardFound As Boolean = False
 		Handango = False
 
 		Dim theDir As New System.IO.DirectoryInfo("\")
-		For Each E2 As FileSystemInfo In theDir.GetFileSystemInfos
-			' Keeps root folders that have both the Directory (16) and Temporary (256) bits,
-			' since 16 + 256 = 272, and skips any whose name contains "NETWORK".
-			If 272 = (E2.Attributes And 272) _
-			  AndAlso InStr(E2.Name.ToUpper, "NETWORK") = 0 Then
-				ComboBox2.Items.Add(E2.Name)
-				laow = True
+		For Each entry As FileSystemInfo In theDir.GetFileSystemInfos
+			' Keeps root folders that have both the Directory and Temporary bits, and skips any
+			' whose name contains "NETWORK".
+			Const cardAttributes As FileAttributes = FileAttributes.Directory Or FileAttributes.Temporary
+			If cardAttributes = (entry.Attributes And cardAttributes) _
+			  AndAlso InStr(entry.Name.ToUpper, "NETWORK") = 0 Then
+				ComboBox2.Items.Add(entry.Name)
+				cardFound = True
 			End If
 		Next
 		ComboBox2.Items.Add("Windows")
-		If Not laow Then
+		If Not cardFound Then
 			ComboBox2.Text = "Windows"
 			ComboBox2.Enabled = False
 			ButtonEx16.Enabled = False
 			ButtonEx17.Enabled = False
 		Else
-			Dim KV() As String
+			Dim sysPath() As String
 			Try
-				KV = Registry.GetStringMulti(Registry.RootKey.CurrentUser, "Software\PItoMem", "SysPath")
-				res = KV(0)
+				sysPath = Registry.GetStringMulti(Registry.RootKey.CurrentUser, "Software\PItoMem", "SysPath")
+				res = sysPath(0)
 			Catch ex As Exception
 				res = ""
 			End Try
@@ -64,26 +65,25 @@ Partial Public Class Form1
 			If InStr(res, "\") = 0 Then
 				res = ""
 				Try
-					KV = Registry.GetStringMulti(Registry.RootKey.LocalMachine, "Loader", "SystemPath")
-					res = KV(0)
+					sysPath = Registry.GetStringMulti(Registry.RootKey.LocalMachine, "Loader", "SystemPath")
+					res = sysPath(0)
 				Catch ex As Exception
 					res = ""
 				End Try
 				If InStr(res, "\") = 0 Then
 					Dim v(0) As String : v(0) = "\Windows\"
-					Dim nv() As String = v
 					Try
 						Registry.CreateKey(Registry.RootKey.LocalMachine, "Loader")
 					Catch ex As Exception
 					End Try
-					Registry.SetStringMulti(Registry.RootKey.LocalMachine, "Loader", "SystemPath", nv)
-					KV = Registry.GetStringMulti(Registry.RootKey.LocalMachine, "Loader", "SystemPath")
+					Registry.SetStringMulti(Registry.RootKey.LocalMachine, "Loader", "SystemPath", v)
+					sysPath = Registry.GetStringMulti(Registry.RootKey.LocalMachine, "Loader", "SystemPath")
 				End If
 				Try
 					Registry.CreateKey(Registry.RootKey.CurrentUser, "Software\PItoMem")
 				Catch ex As Exception
 				End Try
-				Registry.SetStringMulti(Registry.RootKey.CurrentUser, "Software\PItoMem", "SysPath", KV)
+				Registry.SetStringMulti(Registry.RootKey.CurrentUser, "Software\PItoMem", "SysPath", sysPath)
 				Registry.SetString(Registry.RootKey.CurrentUser, "Software\PItoMem", "SPLocation", "Windows")
 			End If
 			res = Registry.GetString(Registry.RootKey.CurrentUser, "Software\PItoMem", "SPLocation")
@@ -102,7 +102,7 @@ Partial Public Class Form1
 	End Sub
 	
 	Private Sub ButtonEx16_Click(ByVal sender As Object, ByVal e As EventArgs) Handles ButtonEx16.Click
-		Dim E1 As String
+		Dim fileName As String
 		Dim qstr As String = "Please be sure that you have closed Pocket Informant." & vbCr & vbCr & "Continue?"
 		Dim answer As DialogResult = MessageBox.Show(qstr, "Stop!", MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2)
 		If answer = DialogResult.No Then Exit Sub
@@ -121,21 +121,21 @@ Partial Public Class Form1
 			End If
 		End If
 
-		Dim cKV() As String
-		Dim cKV2() As String
+		Dim savedPath() As String
+		Dim searchPath() As String
 		' The search path is rebuilt from the saved SysPath rather than the current loader
 		' value, so applying the move again to the same card adds no second entry.
-		cKV = Registry.GetStringMulti(Registry.RootKey.CurrentUser, "Software\PItoMem", "SysPath")
+		savedPath = Registry.GetStringMulti(Registry.RootKey.CurrentUser, "Software\PItoMem", "SysPath")
 		Registry.SetString(Registry.RootKey.CurrentUser, "Software\PItoMem", "SPLocation", Trim(ComboBox2.Text))
 		' ReDim gives Length + 1 slots, leaving the last one for the card folder. For example,
 		' SysPath {"\Windows\"} becomes {"\Windows\", "\Card\PI_DLLs\"}.
-		ReDim cKV2(cKV.Length)
+		ReDim searchPath(savedPath.Length)
 		Dim i As Integer
-		For i = 0 To cKV.Length - 1 Step 1
-			cKV2(i) = cKV(i)
+		For i = 0 To savedPath.Length - 1 Step 1
+			searchPath(i) = savedPath(i)
 		Next
-		cKV2(cKV.Length) = "\" & Trim(ComboBox2.Text) & "\PI_DLLs\"
-		Registry.SetStringMulti(Registry.RootKey.LocalMachine, "Loader", "SystemPath", cKV2)
+		searchPath(savedPath.Length) = "\" & Trim(ComboBox2.Text) & "\PI_DLLs\"
+		Registry.SetStringMulti(Registry.RootKey.LocalMachine, "Loader", "SystemPath", searchPath)
 
 		Try
 			System.IO.Directory.CreateDirectory("\" & Trim(ComboBox2.Text) & "\PI_DLLs\")
@@ -144,15 +144,15 @@ Partial Public Class Form1
 		Cursor.Current = Cursors.WaitCursor
 		qtymovida = 0
 		movido = False
-		For Each E1 In filestomove
+		For Each fileName In filestomove
 			indmov = False
-			movefiles("\Windows\" & E1, "\" & Trim(ComboBox2.Text) & "\PI_DLLs\" & E1)
+			movefiles("\Windows\" & fileName, "\" & Trim(ComboBox2.Text) & "\PI_DLLs\" & fileName)
 			' If the move failed while the source is still in \Windows, the card copy is
 			' removed so only one copy remains.
 			If Not indmov Then
 				Try
-					If IO.File.Exists("\Windows\" & E1) Then
-						DeleteFile("\" & Trim(ComboBox2.Text) & "\PI_DLLs\" & E1)
+					If IO.File.Exists("\Windows\" & fileName) Then
+						DeleteFile("\" & Trim(ComboBox2.Text) & "\PI_DLLs\" & fileName)
 					End If
 				Catch ex As Exception
 				End Try
@@ -180,17 +180,17 @@ Partial Public Class Form1
 			' from the search path.
 			Registry.SetStringMulti(Registry.RootKey.LocalMachine, "Loader", "SystemPath", syskv)
 			movido = False
-			Dim E1 As String
+			Dim fileName As String
 			Cursor.Current = Cursors.WaitCursor
 			qtymovida = 0
-			For Each E1 In filestomove
-				movefiles(storage & "\" & E1, "\Windows\" & E1)
+			For Each fileName In filestomove
+				movefiles(storage & "\" & fileName, "\Windows\" & fileName)
 				' Deletes the card copy only when the move back left both copies.
-				If (IO.File.Exists("\Windows\" & E1) And IO.File.Exists(storage & "\" & E1)) Then
+				If (IO.File.Exists("\Windows\" & fileName) And IO.File.Exists(storage & "\" & fileName)) Then
 					Try
-						DeleteFile(storage & "\" & E1)
+						DeleteFile(storage & "\" & fileName)
 					Catch ex As Exception
-						MsgBox("File " & E1 & " in use." _
+						MsgBox("File " & fileName & " in use." _
 						  & "The program was unable to delete this file from " & storage & "\")
 					End Try
 				End If
@@ -230,8 +230,8 @@ Partial Public Class Form1
 			' Only moves out of a "Windows" path are counted, so the Undo moves back leave
 			' qtymovida, movido and indmov unchanged.
 			If Not IO.File.Exists(Origen) And Not InStr(Origen, "Windows") = 0 Then
-				Dim F2 As New FileInfo(Destino)
-				qtymovida = qtymovida + F2.Length
+				Dim movedFile As New FileInfo(Destino)
+				qtymovida = qtymovida + movedFile.Length
 				movido = True
 				indmov = True
 			End If
@@ -259,12 +259,12 @@ Partial Public Class Form1
 	
 	Private Sub MenuItem8_Click(ByVal sender As Object, ByVal e As EventArgs) Handles MenuItem8.Click
 		Dim VentanaR As New Registration
-		Dim viaRegistro As String = "PItoMem"
+		Dim title As String = "PItoMem"
 		Me.Text = ""
-		VentanaR.Text = viaRegistro
+		VentanaR.Text = title
 		VentanaR.ShowDialog()
 		VentanaR.Close()
-		Me.Text = viaRegistro
+		Me.Text = title
 	End Sub
 	
 
@@ -326,12 +326,12 @@ Partial Public Class Form1
 	
 	Private Sub MenuItem6_Click(ByVal sender As Object, ByVal e As EventArgs) Handles MenuItem6.Click
 		Dim ventA As New About
-		Dim viaREGIST As String = "PItoMem"
+		Dim title As String = "PItoMem"
 		Me.Text = ""
-		ventA.Text = viaREGIST
+		ventA.Text = title
 		ventA.ShowDialog()
 		ventA.Close()
-		Me.Text = viaREGIST
+		Me.Text = title
 	End Sub
 
 	Private Function RPNGen() As Long
