@@ -104,11 +104,8 @@ Public Class Registry
        ByVal valueName As String, _
        ByVal valor As String) _
        As Integer
-        Dim v As Integer = 0
         Dim datos() As Byte
-        datos = Nothing
         Try
-            ReDim datos(Len(valor) - 1)
             datos = Text.Encoding.Unicode.GetBytes(valor.ToCharArray())
             SetValue(rootKey, keyName, valueName, datos, Registry.REG_SZ)
         Catch
@@ -138,11 +135,8 @@ Public Class Registry
        ByVal valueName As String, _
        ByVal valor As String) _
        As Integer
-        Dim v As Integer = 0
         Dim datos() As Byte
-        datos = Nothing
         Try
-            ReDim datos(Len(valor) - 1)
             datos = Text.Encoding.Unicode.GetBytes(valor.ToCharArray())
             SetValue(rootKey, keyName, valueName, datos, Registry.REG_EXPAND_SZ)
         Catch
@@ -155,10 +149,8 @@ Public Class Registry
        ByVal valueName As String, _
        ByVal valor As String()) _
        As Integer
-        Dim v As Integer = 0
         Dim cad As String
         Dim datos() As Byte
-        datos = Nothing
         Try
             If (valor.Length > 0) Then
                 ' Items are joined with nulls, and each one, including the last, ends in a null.
@@ -171,7 +163,6 @@ Public Class Registry
                 cad = ControlChars.NullChar
             End If
             cad = cad & ControlChars.NullChar
-            ReDim datos(Len(cad) - 1)
             datos = Text.Encoding.Unicode.GetBytes(cad)
             SetValue(rootKey, keyName, valueName, datos, Registry.REG_MULTI_SZ)
         Catch
@@ -215,11 +206,8 @@ Public Class Registry
        ByVal valueName As String, _
        ByVal valor As Integer) _
        As Integer
-        Dim v As Integer = 0
         Dim datos() As Byte
-        datos = Nothing
         Try
-            ReDim datos(3)
             datos = BitConverter.GetBytes(valor)
             SetValue(rootKey, keyName, valueName, datos, Registry.REG_DWORD)
         Catch
@@ -253,7 +241,6 @@ Public Class Registry
        ByVal valueName As String, _
        ByVal valor() As Byte) _
        As Integer
-        Dim v As Integer = 0
         Try
             SetValue(rootKey, keyName, valueName, valor, Registry.REG_BINARY)
         Catch
@@ -306,7 +293,7 @@ Public Class Registry
             Next cont
             ' If the key cannot be opened, this is never reached and the function returns Nothing.
             ' A key with no subkeys gives a zero-length array.
-            ListKeys = CType(v, Array)
+            ListKeys = v
             Registry.WinApi.RegCloseKey(key)
         End If
     End Function
@@ -320,7 +307,7 @@ Public Class Registry
         Dim nom As String
         Dim valor As String
         Dim valor_byte() As Byte
-        Dim reservado As Int32
+        Dim tipo As Int32
         Dim lista As New Collections.ArrayList
         Dim v As valor_registro
 
@@ -334,7 +321,7 @@ Public Class Registry
             valor = Space(255)
             TamBuffNom = 255
             TamBuffVal = 255
-            While (Registry.WinApi.RegEnumValue(key, cont, nom, TamBuffNom, 0, reservado, valor, TamBuffVal) <> Registry.ERROR_NO_MORE_ITEMS)
+            While (Registry.WinApi.RegEnumValue(key, cont, nom, TamBuffNom, 0, tipo, valor, TamBuffVal) <> Registry.ERROR_NO_MORE_ITEMS)
                 nom = Left(nom, TamBuffNom)
                 ' TamBuffVal comes back as a byte count. The string buffer is re-encoded as
                 ' UTF-16, and its first TamBuffVal bytes become the raw data.
@@ -348,7 +335,7 @@ Public Class Registry
                 For i = 0 To TamBuffVal - 1
                     v.data(i) = valor_byte(i)
                 Next i
-                v.tipo = reservado
+                v.tipo = tipo
                 v.nombre = nom
 
                 lista.Add(v)
@@ -365,7 +352,7 @@ Public Class Registry
             For cont = 0 To lista.Count - 1
                 valores(cont) = CType(lista(cont), Registry.valor_registro)
             Next cont
-            ListValues = CType(valores, Array)
+            ListValues = valores
             Registry.WinApi.RegCloseKey(key)
         End If
     End Function
@@ -499,12 +486,9 @@ Public Class Registry
                     valor_mostrado = valor_mostrado & Hex(v.data(cont)).PadLeft(2, "0"c) & " "
                 Next cont
         End Select
-        Dim tr As Char()
-        ReDim tr(0)
-        tr(0) = ControlChars.NullChar
         ' Trailing nulls are trimmed first, then RTrim removes the space left after the last hex
         ' byte. Bytes 0A FF end up as "0A FF".
-        ValorRegistroACadena = RTrim(Valor_Mostrado.TrimEnd(tr))
+        ValorRegistroACadena = RTrim(valor_mostrado.TrimEnd(ControlChars.NullChar))
     End Function
 
     Public Shared Function ValorRegistroACadenaGuardar(ByVal v As valor_registro) As String
@@ -528,10 +512,7 @@ Public Class Registry
                     valor_mostrado = valor_mostrado & Hex(v.data(cont)).PadLeft(2, "0"c) & " "
                 Next cont
         End Select
-        Dim tr As Char()
-        ReDim tr(0)
-        tr(0) = ControlChars.NullChar
-        ValorRegistroACadenaGuardar = RTrim(Valor_Mostrado.TrimEnd(tr))
+        ValorRegistroACadenaGuardar = RTrim(valor_mostrado.TrimEnd(ControlChars.NullChar))
     End Function
 
     Public Shared Function CadenaGuardarAValorRegistro(ByVal nombre As String, ByVal tipo As Integer, ByVal valor As String) As valor_registro
@@ -540,15 +521,12 @@ Public Class Registry
         Select Case tipo
             Case Registry.REG_SZ
                 'Reg_SZ'
-                ReDim donde(Len(valor) - 1)
                 ' No terminating null is added, which matches SetString.
                 donde = Text.Encoding.Unicode.GetBytes(valor.ToCharArray())
             Case Registry.REG_EXPAND_SZ
-                ReDim donde(Len(valor) - 1)
                 donde = Text.Encoding.Unicode.GetBytes(valor.ToCharArray())
             Case Registry.REG_DWORD
                 'Reg_DWORD'
-                ReDim donde(3)
                 ' Val reads only the leading number and gives 0 for text that is not numeric. A
                 ' value outside the Int32 range makes CInt throw OverflowException.
                 donde = BitConverter.GetBytes(CInt(Val(valor)))
