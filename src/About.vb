@@ -10,8 +10,7 @@ Public Class About
 		Else
 			Label7.Text = "www.vendor.example"
 		End If
-        ' Shows all four assembly version parts, for example 1.2.0.0.
-        Dim strVersion As String = System.Reflection.Assembly.GetExecutingAssembly().GetName().Version.ToString
-		Label8.Text = strVersion
+		' Shows all four assembly version parts, for example 1.2.0.0.
+		Label8.Text = System.Reflection.Assembly.GetExecutingAssembly().GetName().Version.ToString
 	End Sub
 End Class

@@ -23,8 +23,8 @@ Friend Module mGeneral
 
     Public Function ResetPocketPC() As Integer
         Dim i As Integer = 0
-        Dim Result As Integer = CTL_CODE(FILE_DEVICE_HAL, 15, METHOD_BUFFERED, FILE_ANY_ACCESS)
-        Return KernelIoControl(Result, IntPtr.Zero, 0, IntPtr.Zero, 0, i)
+        Dim controlCode As Integer = CTL_CODE(FILE_DEVICE_HAL, 15, METHOD_BUFFERED, FILE_ANY_ACCESS)
+        Return KernelIoControl(controlCode, IntPtr.Zero, 0, IntPtr.Zero, 0, i)
     End Function
     Public Function SoftReset() As Integer
         Dim resp As DialogResult
@@ -99,8 +99,7 @@ Friend Module mGeneral
     End Function
 
     Function DeviceName() As String
-        Dim strHostName As String = System.Net.Dns.GetHostName
-        Return strHostName
+        Return System.Net.Dns.GetHostName
     End Function
 #End Region
 #End Region
